@@ -5,7 +5,7 @@ using System.Web.Services.Protocols;
 using System.Xml.Serialization;
 using TMSWebSvcObj;
 
-[System.Web.Services.WebServiceAttribute(Namespace = "http://www.quameza.example/")]
+[System.Web.Services.WebServiceAttribute(Namespace = "http://www.tablebooking.example/")]
 [System.Web.Services.WebServiceBinding(ConformsTo = WsiProfiles.BasicProfile1_1)]
 public class WebTMSServices : System.Web.Services.WebService {       
     private WebSvcObjClass _oTMSWeb;

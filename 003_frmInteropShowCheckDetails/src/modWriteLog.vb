@@ -214,13 +214,13 @@ Errhand:
         For idx = 0 To UBound(aryFolder)
             ' Each pass extends the path by one segment, so parents are created before their
             ' children. Existing drive roots are left as they are.
-            If sPath = "" Then
+            If idx = 0 Then
                 sPath = aryFolder(idx)
             Else
                 sPath = sPath + "\" & aryFolder(idx)
             End If
             '-Create Directory if not exists
-            fso = New IO.DirectoryInfo(sPath)
+            fso = New IO.DirectoryInfo(sPath & "\")
             If Not fso.Exists Then
                 fso.Create()
             End If
@@ -248,7 +248,7 @@ crhand:
 
             For Each sPeriodLogDir In System.IO.Directory.GetDirectories(sLogDir)
                 For Each sArchiveLogDir In System.IO.Directory.GetFiles(sPeriodLogDir)
-                    sFN = sArchiveLogDir.Substring(sArchiveLogDir.LastIndexOf("\") + 1)
+                    sFN = IO.Path.GetFileName(sArchiveLogDir)
                     ' The 4-character extension and the "<app name>_" prefix are stripped, leaving
                     ' yyyyMMdd. Such strings compare in date order, so a plain string comparison
                     ' against the cutoff works.

@@ -5,7 +5,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using System.Net.Mail;
-using SOSEnum;
 
 /// <summary>
 /// Summary description for Global
@@ -27,5 +26,17 @@ public static class Global
     /// </summary>
     public static WebUpdateTimer _webTMSServer;
     public static WebUpdateTimer WebTMSServer { get { return _webTMSServer; } set { _webTMSServer = value; } }
+
+    /// <summary>
+    /// Saves a member's picture under the site's MemberPicture folder and returns its file name.
+    /// </summary>
+    public static string SaveImage(byte[] image)
+    {
+        string sFileName = System.Guid.NewGuid().ToString("N") + ".jpg";
+        string sDir = System.IO.Path.Combine(HttpRuntime.AppDomainAppPath, "MemberPicture");
+        System.IO.Directory.CreateDirectory(sDir);
+        System.IO.File.WriteAllBytes(System.IO.Path.Combine(sDir, sFileName), image);
+        return sFileName;
+    }
 
 }

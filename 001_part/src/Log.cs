@@ -21,7 +21,7 @@ public class Log
     /// at least LogLevel. For example, LogLevel 2 keeps Warning (2), Config (3) and Exception (5)
     /// and drops Debug and Info.
     /// </summary>
-    public enum Type { Debug=0,Info,Warning,Config,Exception=5};
+    public enum Type { Debug=0,Info,Warning,Config,Exception=5,DEBUG=Debug,INFO=Info,PROCESS=4,ERROR=Exception,EXCEP=Exception,Error=Exception};
     /// <summary>
     /// 0 lets every type through until LogLevels is set.
     /// </summary>

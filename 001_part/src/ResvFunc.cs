@@ -173,6 +173,7 @@ public class ResvFunc : System.Web.Services.WebService
 
     [System.Xml.Serialization.XmlInclude(typeof(Resv))]
     [System.Xml.Serialization.XmlInclude(typeof(ResvTable))]
+    [WebMethod()]
     public long CreatePendingResv(string sessionID, Resv resv, ResvTable[] resvTable, Payment[] payment, ref int reserveID, ref string confirmNo)
     {
         string sResvInfo = "";

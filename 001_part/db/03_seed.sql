@@ -83,15 +83,17 @@ GO
 INSERT INTO tbl_Allotment (OutletID, AllotDate, TableCover, MPTime, RemainAllotment, AllotmentType, LastModifiedTime) VALUES
     (1, '2026-12-20 00:00:00', 4, '2026-12-20 12:00:00', 2, 0, '2026-12-01 10:00:00');
 GO
+-- The web reference: the online-booking service's stand-in (stubs/WebBookingService) on this host, polled every 5 s.
 INSERT INTO tbl_WebRefInfo (ParaName, ParaValue) VALUES
     ('WebTMSSvrRef', 'http://127.0.0.1:8780/WebBooking/WebServiceServer.asmx'),
     ('WebTMSLoginID', 'TMSWEB'),
     ('WebTMSLoginPasswd', 'tmsweb01'),
-    ('WebTMSPollPeriod', '10000'),
+    ('WebTMSPollPeriod', '5000'),
     ('WebTMSProxy', ''),
     ('WebTMSMerchantID', '1001');
 GO
--- Local changes queued for the web: a cancelled web reservation, an arrival, an arrival undone.
+-- Local changes queued for the web: a cancelled web reservation, an arrival, an arrival undone (of 5004,
+-- which the web no longer holds: its sends fail, are marked R and then F).
 INSERT INTO tbl_WebUpdate (OutletID, TableName, FieldName, FieldID, Type, Status, RetryTime) VALUES
     (2, 'tbl_Reservation', 'ReserveID', '5', 'resv_cancel', 'N', 0),
     (1, 'tbl_Reservation', 'ReserveID', '6', 'mark_arrival', 'N', 0),

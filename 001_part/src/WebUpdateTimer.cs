@@ -479,7 +479,7 @@ public class WebUpdateTimer
 												resv.outletCode=vOutletCode;
 											}
 											resv.reserveDate=Convert.ToDateTime(resvRow["ReserveDate"].ToString());
-											if (resv.reserveTime==Convert.ToDateTime("1-1-1 00:00:00"))
+											if (resv.reserveTime==DateTime.MinValue)
 											{
 												resv.reserveTime=Convert.ToDateTime(resvRow["ReserveTime"].ToString());
 											}

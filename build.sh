@@ -39,8 +39,13 @@ for s in 001_part/start.sh; do
   if [ -f "$s" ]; then bash "$s" start </dev/null; started="$started $s"; fi
 done
 
+failed=""
 for p in $projects; do
   case "$p" in
-    *[Tt]est*) dotnet test "$p" --no-build -nologo </dev/null ;;
+    *[Tt]est*) dotnet test "$p" --no-build -nologo </dev/null || failed="$failed $p" ;;
   esac
 done
+if [ -n "$failed" ]; then
+  echo "build.sh: tests failed in:$failed" >&2
+  exit 1
+fi

@@ -51,9 +51,10 @@ static class Host
         }
     }
 
-    /// <summary>A file's text, read beside the writer that holds it open.</summary>
+    /// <summary>A file's text, read beside the writer that holds it open; "" until it is written.</summary>
     public static string ReadShared(string path)
     {
+        if (!File.Exists(path)) return "";
         using (StreamReader reader = new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
         {
             return reader.ReadToEnd();

@@ -1,5 +1,5 @@
 // Stand-in for the NSpring logging library (not served by NuGet): only what the project's Log.cs
-// files call. A FileLogger writes each entry, formatted by its pattern, to its file.
+// files call. A FileLogger writes each entry, formatted by its pattern, to its file, one entry a line.
 using System;
 using System.IO;
 using System.Text;
@@ -58,7 +58,7 @@ namespace NSpring.Logging.Loggers
             _writer = null;
         }
 
-        /// <summary>Writes one entry as the format gives it, with no line end of its own.</summary>
+        /// <summary>Writes one entry as the format gives it, followed by a line end ("\n").</summary>
         public void Log(Level level, string text)
         {
             if (level < Level) return;
@@ -67,7 +67,7 @@ namespace NSpring.Logging.Loggers
                 .Replace("{ts}", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff"))
                 .Replace("{ln:1w}", level.ToString().Substring(0, 1))
                 .Replace("{msg}", text);
-            lock (_writer) _writer.Write(entry);
+            lock (_writer) _writer.Write(entry + "\n");
         }
 
         public void Flush()

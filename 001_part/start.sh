@@ -68,6 +68,9 @@ start() {
   mkdir -p "$run/nginx" out/webtms/log
   apps="/WebTMS:$top/out/webtms/site"
   deploy 001_part/site out/webtms/site 001_part/src
+  # CheckWebTMSServices reads ..\site\Web.Config (MONO_IOMAP maps backslashes, not case): laid before
+  # the host starts, so that the host never sees a new config file in the running site.
+  ln -sfn Web.config out/webtms/site/Web.Config
   if [ -d stubs/WebBookingService/site ]; then
     deploy stubs/WebBookingService/site out/webbooking/site stubs/WebBookingService
     apps="$apps,/WebBooking:$top/out/webbooking/site"

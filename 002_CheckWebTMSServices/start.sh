@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Lays CheckWebTMSServices out at out/webtms/CheckWebTMSServices/, beside the site and log folders
-# that `bash 001_part/start.sh` deploys, and runs it there with the given arguments (e.g. -tr).
+# that `bash 001_part/start.sh` deploys (with the site's Web.Config link), and runs it there with the
+# given arguments (e.g. -tr). It changes nothing in the site folder.
 # Its log is out/webtms/CheckWebTMSServices/CheckWebTMS.log.
 set -eu
 root="$(cd "$(dirname "$0")/.." && pwd)"
@@ -12,12 +13,6 @@ fi
 tool="$root/out/webtms/CheckWebTMSServices"
 mkdir -p "$tool"
 cp "$build/CheckWebTMSServices.exe" "$build/CheckWebTMSServices.exe.config" "$tool/"
-# The tool looks for ..\site\Web.Config; the site ships Web.config, and MONO_IOMAP maps the
-# backslashes but not the case. A link lets it find the site's file; when that file is missing, the
-# link goes and the tool writes Web.Config back from its resources.
-site="$root/out/webtms/site"
-[ -e "$site/Web.Config" ] || rm -f "$site/Web.Config"
-[ ! -f "$site/Web.config" ] || [ -e "$site/Web.Config" ] || ln -s Web.config "$site/Web.Config"
 cd "$tool"
 export MONO_IOMAP=all
 exec mono CheckWebTMSServices.exe "$@"

@@ -12,6 +12,17 @@ BEGIN
 END
 GO
 
+-- The website's static table config: the meal periods, with their start and end times.
+CREATE PROCEDURE sp_GetSystemConfig
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT MealPeriodCode, MealPeriodName, StartTime, EndTime
+    FROM tbl_MealPeriod
+    ORDER BY MealPeriodCode;
+END
+GO
+
 -- An agent's reservations (made under its web login) with a reserve date in the range.
 CREATE PROCEDURE sp_RALLELIA_GetResvByLoginID
     @StartDate datetime,

@@ -960,7 +960,40 @@ public class ResvFunc : System.Web.Services.WebService
     [WebMethod()]
     public DataSet GetSystemConfig()
     {
-        return null;
+        DataSet ds = null;
+
+        try
+        {
+            Log.WriteLog(Log.Type.INFO, "[" + MethodBase.GetCurrentMethod().DeclaringType.Name + ":" + MethodBase.GetCurrentMethod().Name + "]", "Access ...");
+
+            //------ Create and assign connection
+            DBServer.SetConnection(_oTMSWeb.GetConnectionString(Global.ConnectionKey));
+
+            //------ Call sp
+            ds = DBServer.RunSPRnDataSet("sp_GetSystemConfig");
+
+            //------ Check dataset return
+            if (ds.Tables.Count > 0)
+            {
+                Log.WriteLog(Log.Type.INFO, "[" + MethodBase.GetCurrentMethod().DeclaringType.Name + ":" + MethodBase.GetCurrentMethod().Name + "]", "Return: Dataset");
+            }
+            else
+            {
+                throw new Exception("Return: Empty");
+            }
+
+            return ds;
+        }
+        catch (Exception ex)
+        {
+            Log.WriteLog(Log.Type.ERROR, "[" + MethodBase.GetCurrentMethod().DeclaringType.Name + "-" + MethodBase.GetCurrentMethod().Name + "]", "Exception: " + Convert.ToString(ex.Message.ToString()));
+            ds = null;
+            return ds;
+        }
+        finally
+        {
+            Log.WriteLog(Log.Type.INFO, "[" + MethodBase.GetCurrentMethod().DeclaringType.Name + ":" + MethodBase.GetCurrentMethod().Name + "]", "Access Success");
+        }
     }
 
     //---------------------------------------------

@@ -31,6 +31,13 @@ public class RetrieveTests
     }
 
     [Fact]
+    public void GetSystemConfigListsTheMealPeriods()
+    {
+        XElement[] rows = Host.Rows(Host.Call("ResvFunc.asmx", Ns, "GetSystemConfig"));
+        Assert.Equal(new[] { "Lunch", "Tea", "Dinner" }, Col(rows, "MealPeriodName"));
+    }
+
+    [Fact]
     public void RetrieveResvByWebLoginGivesTheLoginsReservationsInRange()
     {
         XElement[] rows = Host.Rows(Host.Call("ResvFunc.asmx", Ns, "RetrieveResvByWebLogin",

@@ -5,6 +5,9 @@ using System.Net;
 using System.Text;
 using System.Xml.Linq;
 
+// The test classes call the hosted site one after another, so the first request to WebTMSServices.asmx comes alone.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 /// <summary>SOAP calls to the site that 001_part/start.sh hosts, and the folders it deploys.</summary>
 static class Host
 {
